@@ -297,7 +297,7 @@ Public Shared Function GetAsyncKeyState(ByVal VK As Integer) As Integer
                                     Obj(ctr).MoveY = 4
                                     Obj(ctr).CanDestroy = False
                                     Points += 10
-                                    nPlaySound("GAME\3.wav")
+                                    nPlaySound("GAME/3.wav")
                                 End If
                             End If
                         Next
@@ -332,29 +332,29 @@ Public Shared Function GetAsyncKeyState(ByVal VK As Integer) As Integer
         ' pixels.
         Me.ClientSize = New Size(800, 600)
         nDX9_CreateDevice(Me.Handle, 800, 600)
-        Haus = nDX9_LoadSprite("GAME\Haus.bmp", &HFFFF00FF)
-        Tier = nDX9_LoadSprite("GAME\Tier.bmp", &HFFFF00FF)
-        Tier2 = nDX9_LoadSprite("GAME\Tier2.bmp", &HFFFF00FF)
-        Knochen = nDX9_LoadSprite("GAME\Knochen.bmp", &HFFFF00FF)
-        Vogel = nDX9_LoadSprite("GAME\Vogel.bmp", &HFFFF00FF)
-        Vogel2 = nDX9_LoadSprite("GAME\Vogel2.bmp", &HFFFF00FF)
-        Busch = nDX9_LoadSprite("GAME\Busch.bmp", &HFFFF00FF)
-        Baum = nDX9_LoadSprite("GAME\Baum.bmp", &HFFFF00FF)
-        Wolke = nDX9_LoadSprite("GAME\Wolke.bmp", &HFFFF00FF)
-        Back = nDX9_LoadSprite("GAME\Back.jpg", &HFFFF00FF)
-        Start = nDX9_LoadSprite("GAME\Start.bmp", &HFFFF00FF)
+        Haus = nDX9_LoadSprite("GAME/Haus.bmp", &HFFFF00FF)
+        Tier = nDX9_LoadSprite("GAME/Tier.bmp", &HFFFF00FF)
+        Tier2 = nDX9_LoadSprite("GAME/Tier2.bmp", &HFFFF00FF)
+        Knochen = nDX9_LoadSprite("GAME/Knochen.bmp", &HFFFF00FF)
+        Vogel = nDX9_LoadSprite("GAME/Vogel.bmp", &HFFFF00FF)
+        Vogel2 = nDX9_LoadSprite("GAME/Vogel2.bmp", &HFFFF00FF)
+        Busch = nDX9_LoadSprite("GAME/Busch.bmp", &HFFFF00FF)
+        Baum = nDX9_LoadSprite("GAME/Baum.bmp", &HFFFF00FF)
+        Wolke = nDX9_LoadSprite("GAME/Wolke.bmp", &HFFFF00FF)
+        Back = nDX9_LoadSprite("GAME/Back.jpg", &HFFFF00FF)
+        Start = nDX9_LoadSprite("GAME/Start.bmp", &HFFFF00FF)
 
         ' These are loaded from the same files as the textures and are used for per-pixel hit
         ' tests on the CPU. Each object must be given the bitmap that matches its texture.
-        ImgHaus = New Bitmap("GAME\Haus.bmp")
-        ImgTier = New Bitmap("GAME\Tier.bmp")
-        ImgTier2 = New Bitmap("GAME\Tier2.bmp")
-        ImgKnochen = New Bitmap("GAME\Knochen.bmp")
-        ImgVogel = New Bitmap("GAME\Vogel.bmp")
-        ImgVogel2 = New Bitmap("GAME\Vogel2.bmp")
-        ImgBusch = New Bitmap("GAME\Busch.bmp")
-        ImgBaum = New Bitmap("GAME\Baum.bmp")
-        ImgWolke = New Bitmap("GAME\Wolke.bmp")
+        ImgHaus = New Bitmap("GAME/Haus.bmp")
+        ImgTier = New Bitmap("GAME/Tier.bmp")
+        ImgTier2 = New Bitmap("GAME/Tier2.bmp")
+        ImgKnochen = New Bitmap("GAME/Knochen.bmp")
+        ImgVogel = New Bitmap("GAME/Vogel.bmp")
+        ImgVogel2 = New Bitmap("GAME/Vogel2.bmp")
+        ImgBusch = New Bitmap("GAME/Busch.bmp")
+        ImgBaum = New Bitmap("GAME/Baum.bmp")
+        ImgWolke = New Bitmap("GAME/Wolke.bmp")
     End Sub
 
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing

@@ -43,4 +43,14 @@ Namespace My
             End Get
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>  _
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.MiniGame.My.MySettings
+            Get
+                Return Global.MiniGame.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
