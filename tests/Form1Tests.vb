@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports NUnit.Framework
@@ -20,6 +21,46 @@ Public Class Form1Tests
         ' Disposed, not closed: FormClosing ends the process.
         Game.Dispose()
         Application.DoEvents()
+    End Sub
+
+    <Test()> _
+    Public Sub AShotHitsOnlyTheFrontObject()
+        Environment.CurrentDirectory = TestContext.CurrentContext.TestDirectory
+        Dim Game As New Form1()
+        Game.Show()
+        Application.DoEvents()
+        ' The round runs in the Click handler and ends in End: a timer steps in between its frames,
+        ' and an exception, handed on by Rethrow, leaves it.
+        Dim Until As DateTime = DateTime.Now.AddSeconds(5)
+        Dim Frames As New Timer With {.Interval = 1}
+        AddHandler Frames.Tick, Sub()
+                                    If Game.running AndAlso Not Game.Obj(8).used Then
+                                        ' Slots 0 to 6 hold the scenery; the bird behind, in layer 1, takes the lower slot.
+                                        Game.AddObj(1, True, 330, 100, 0, 0, Game.Vogel, Game.ImgVogel)
+                                        Game.AddObj(0, True, 330, 100, 0, 0, Game.Vogel2, Game.ImgVogel2)
+                                        ' Later than a double click, too soon for a bird to fly in.
+                                        Process.Start("xdotool", "sleep 0.6 click 1")
+                                    ElseIf Game.Obj(8).used AndAlso (Not Game.Obj(8).CanDestroy OrElse DateTime.Now > Until) Then
+                                        Throw New OperationCanceledException()
+                                    End If
+                                End Sub
+        Dim Rethrow As Threading.ThreadExceptionEventHandler = Sub(Sender, Args) Throw Args.Exception
+        AddHandler Application.ThreadException, Rethrow
+        Frames.Start()
+        Process.Start("xdotool", "mousemove --window " & Game.Handle.ToString() & " 340 110 click 1")
+        Try
+            Do While DateTime.Now < Until
+                Application.DoEvents()
+            Loop
+        Catch Ended As OperationCanceledException
+        Finally
+            Frames.Stop()
+            RemoveHandler Application.ThreadException, Rethrow
+            Game.Dispose()
+            Application.DoEvents()
+        End Try
+        Assert.That(Game.Obj(8).CanDestroy, [Is].False, "in front")
+        Assert.That(Game.Obj(7).CanDestroy, [Is].True, "behind")
     End Sub
 
     <Test()> _
