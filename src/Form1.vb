@@ -2,7 +2,7 @@ Imports System
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
 Imports System.Drawing
-Imports System.io
+Imports System.IO
 Imports System.Runtime.InteropServices
 
 Public Class Form1
@@ -44,7 +44,7 @@ Public Class Form1
         nDX9_pp.AutoDepthStencilFormat = Direct3D.DepthFormat.D16
         ' FpuPreserve stops Direct3D from switching the FPU to single precision, which would
         ' otherwise change the results of .NET floating-point math in the whole process.
-        nDX9_Dev = New Direct3D.Device(0, Direct3D.DeviceType.Hardware, Handle, Direct3D.CreateFlags.FpuPreserve Or Direct3D.CreateFlags.SoftwareVertexProcessing, nDX9_PP)
+        nDX9_Dev = New Direct3D.Device(0, Direct3D.DeviceType.Hardware, Handle, Direct3D.CreateFlags.FpuPreserve Or Direct3D.CreateFlags.SoftwareVertexProcessing, nDX9_pp)
         nDX9_Sprite = New Direct3D.Sprite(nDX9_Dev)
         Dim Schriftart As New System.Drawing.Font("Arial", 16)
         nDX9_DefaultFont = New Direct3D.Font(nDX9_Dev, Schriftart)
@@ -137,10 +137,10 @@ Public Function nDX9_LoadSprite(ByVal File As String, ByVal Colorkey As Integer)
         rc1.Height = 1
         rc.X = x
         rc.Y = y
-        rc.Width = bmp.Size.Width
-        rc.Height = bmp.Size.Height
+        rc.Width = Bmp.Size.Width
+        rc.Height = Bmp.Size.Height
         If rc.IntersectsWith(rc1) Then
-            Dim col As Integer = bmp.GetPixel(ptx - rc.x, pty - rc.y).ToArgb
+            Dim col As Integer = Bmp.GetPixel(ptx - rc.X, pty - rc.Y).ToArgb
             If col <> colorkey Then Return True
         End If
         Return False
@@ -179,9 +179,9 @@ Structure GameObject
                 Obj(ctr).CanDestroy = CanDestroy
                 Obj(ctr).x = x
                 Obj(ctr).y = y
-                Obj(ctr).moveX = MoveX
-                Obj(ctr).movey = MoveY
-                Obj(ctr).tex = Tex
+                Obj(ctr).MoveX = MoveX
+                Obj(ctr).MoveY = MoveY
+                Obj(ctr).Tex = Tex
                 Obj(ctr).Bmp = Bmp
                 Return True
             End If
@@ -251,7 +251,7 @@ Public Shared Function GetAsyncKeyState(ByVal VK As Integer) As Integer
             Do
                 ' A value of 0.999 spawns about once per thousand frames, and 0.99 about once per
                 ' hundred.
-                If Rnd() > 0.999 Then AddObj(0, False, -200, Rnd() * 300, 1, 0, Wolke, Imgwolke)
+                If Rnd() > 0.999 Then AddObj(0, False, -200, Rnd() * 300, 1, 0, Wolke, ImgWolke)
                 If Rnd() > 0.999 Then AddObj(0, False, 800, Rnd() * 300, -1, 0, Wolke, ImgWolke)
 
 
@@ -318,7 +318,7 @@ Public Shared Function GetAsyncKeyState(ByVal VK As Integer) As Integer
 
 
             ' The device is released before the program ends.
-            nDX9_Closedevice()
+            nDX9_CloseDevice()
             End
         End If
 
