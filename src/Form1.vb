@@ -290,7 +290,7 @@ Public Shared Function GetAsyncKeyState(ByVal VK As Integer) As Integer
                             ' Hit bitmaps use the same magenta colorkey as the textures, so clicks
                             ' on transparent pixels do not count.
                             If Hit = False AndAlso Obj(ctr).used = True AndAlso Obj(ctr).layer <= Layer AndAlso TestBitmapCollisionWithPoint(Obj(ctr).Bmp, Obj(ctr).x, Obj(ctr).y, MouseX, MouseY, &HFFFF00FF) Then
-                                If Obj(ctr).layer <= Layer Then Hit = True
+                                Hit = True
                                 If Obj(ctr).CanDestroy = True Then 'Getroffenes Objekt fallen lassen
                                     ' The hit object falls 4 pixels per frame. Clearing CanDestroy
                                     ' means it scores only once.
